@@ -194,7 +194,7 @@ Public Class LabelPrinting
         iImageSettings.AntiAlias = True
         Dim bOut As Bitmap
         Dim imgBuf() As Byte
-        Using pjJob As New PrintJob
+        Using pjJob As New Neodynamic.SDK.Printing.PrintJob
             pjJob.Copies = 1
             pjJob.PrintOrientation = Orientation
             pjJob.ThermalLabel = m_tlLabel

@@ -1,3 +1,6 @@
+''' <summary>
+''' Run through Application.Run when the -config option is given.
+''' </summary>
 Public Class frmConfig
 
     ''' <summary>

@@ -1,3 +1,6 @@
+''' <summary>
+''' Run through Application.Run when the -debug option is given.
+''' </summary>
 Public Class frmDebug
 
     Private m_empspService As LanlaToServiceProcessor
