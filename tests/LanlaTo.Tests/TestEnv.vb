@@ -9,7 +9,8 @@ Imports Valtatia.Logging
 ''' </summary>
 Public Module TestEnv
 
-    Public ReadOnly Property ExePath As String = GetType(clsSettings).Assembly.Location
+    ' CodeBase, since xunit runs a shadow copy of each assembly in a folder of its own.
+    Public ReadOnly Property ExePath As String = New Uri(GetType(clsSettings).Assembly.CodeBase).LocalPath
 
     Public Function SqlPort() As String
         Return If(Environment.GetEnvironmentVariable("LANLATO_SQL_PORT"), "14330")
