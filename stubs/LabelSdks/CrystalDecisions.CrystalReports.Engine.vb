@@ -9,7 +9,6 @@
 '   Quantity: {Quantity}
 
 Imports System.Drawing
-Imports System.Drawing.Printing
 Imports System.IO
 Imports System.Text.RegularExpressions
 
@@ -23,7 +22,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
     Public Class ReportDocument
         Implements IDisposable
 
-        Private Shared ReadOnly s_rxPlaceholder As New Regex("\{([^{}]+)\}")
         Private m_strTemplate As String
         Private m_dtData As DataTable
 
@@ -42,7 +40,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         ''' has placeholders and there is no data source.
         ''' </summary>
         Public Sub VerifyDatabase()
-            For Each mPlaceholder As Match In s_rxPlaceholder.Matches(Template)
+            For Each mPlaceholder As Match In Placeholder.Matches(Template)
                 Dim strColumn As String = mPlaceholder.Groups(1).Value.Trim()
                 If m_dtData Is Nothing Then Throw New InvalidOperationException("The report uses {" & strColumn & "} but has no data source.")
                 If Not m_dtData.Columns.Contains(strColumn) Then Throw New InvalidOperationException("The report uses {" & strColumn & "}, which is not a column of the data source.")
@@ -60,7 +58,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
                 lstPages.Add(Template)
             Else
                 For Each drRow As DataRow In m_dtData.Rows
-                    lstPages.Add(s_rxPlaceholder.Replace(Template, Function(m) drRow(m.Groups(1).Value.Trim()).ToString()))
+                    lstPages.Add(Fill(Template, drRow))
                 Next
             End If
             If startPageN <> 0 OrElse endPageN <> 0 Then
@@ -71,26 +69,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
             End If
             If lstPages.Count = 0 Then Return
 
-            Using pdDocument As New PrintDocument()
-                If Not String.IsNullOrEmpty(PrintOptions.PrinterName) Then
-                    ' Mono throws a NullReferenceException for a printer it does not know, so ask first.
-                    If Not PrinterSettings.InstalledPrinters.Cast(Of String)().Contains(PrintOptions.PrinterName) Then Throw New ArgumentException("No printer named '" & PrintOptions.PrinterName & "' is installed.")
-                    pdDocument.PrinterSettings.PrinterName = PrintOptions.PrinterName
-                End If
-                If Not pdDocument.PrinterSettings.IsValid Then Throw New InvalidPrinterException(pdDocument.PrinterSettings)
-                pdDocument.PrinterSettings.Copies = CShort(nCopies)
-                pdDocument.PrinterSettings.Collate = collated
-                Dim intPage As Integer = 0
-                AddHandler pdDocument.PrintPage,
-                    Sub(sender As Object, e As PrintPageEventArgs)
-                        Using fntPage As New Font(FontFamily.GenericMonospace, 10)
-                            e.Graphics.DrawString(lstPages(intPage), fntPage, Brushes.Black, e.MarginBounds)
-                        End Using
-                        intPage += 1
-                        e.HasMorePages = intPage < lstPages.Count
-                    End Sub
-                pdDocument.Print()
-            End Using
+            TextPages.Print(lstPages, PrintOptions.PrinterName, nCopies, collated, FontFamily.GenericMonospace)
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

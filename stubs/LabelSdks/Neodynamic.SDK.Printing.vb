@@ -18,7 +18,6 @@
 '
 ' There is no licence: LicenseOwner and LicenseKey are kept but never read, and every label is
 ' rendered as an unlicensed copy would be, with a TRIAL mark in its top left corner.
-' Code128 bars are not drawn: such an item is drawn as a framed box holding its code.
 
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
@@ -44,7 +43,6 @@ Namespace Neodynamic.SDK.Printing
 
     Public Enum BarcodeSymbology
         Code39Extended
-        Code128
     End Enum
 
     ''' <summary>
@@ -180,13 +178,7 @@ Namespace Neodynamic.SDK.Printing
                     g.DrawString(strHuman, fntText, Brushes.Black, New RectangleF(rcBox.X, rcBars.Bottom, rcBox.Width, sngTextHeight), sfCentre)
                 End If
 
-                If Symbology = BarcodeSymbology.Code128 Then
-                    sfCentre.LineAlignment = StringAlignment.Center
-                    g.DrawRectangle(Pens.Black, rcBars.X, rcBars.Y, rcBars.Width - 1, rcBars.Height - 1)
-                    g.DrawString("Code 128: " & strCode, fntText, Brushes.Black, rcBars, sfCentre)
-                Else
-                    DrawCode39(g, rcBars, intDpi, ToCode39(strCode))
-                End If
+                DrawCode39(g, rcBars, intDpi, ToCode39(strCode))
             End Using
         End Sub
 

@@ -10,15 +10,11 @@
 '   Parcel {ParcelNo}
 
 Imports System.Drawing
-Imports System.Drawing.Printing
 Imports System.IO
-Imports System.Text.RegularExpressions
 
 Namespace Valtatia.ExLabel.SDK
 
     Public Class ExLabelPrinting
-
-        Private Shared ReadOnly s_rxPlaceholder As New Regex("\{([^{}]+)\}")
 
         Public Property ExLabelFilePath As String
         ''' <summary>Nothing or empty prints on the system default printer.</summary>
@@ -37,30 +33,11 @@ Namespace Valtatia.ExLabel.SDK
 
             Dim lstLabels As New List(Of String)
             For Each drRow As DataRow In dtData.Rows
-                lstLabels.Add(s_rxPlaceholder.Replace(strTemplate, Function(m) drRow(m.Groups(1).Value.Trim()).ToString()))
+                lstLabels.Add(Fill(strTemplate, drRow))
                 If Not blnAllRows Then Exit For
             Next
 
-            Using pdDocument As New PrintDocument()
-                Dim strPrinter As String = If(String.IsNullOrEmpty(strPrinterName), PrinterName, strPrinterName)
-                If Not String.IsNullOrEmpty(strPrinter) Then
-                    ' Mono throws a NullReferenceException for a printer it does not know, so ask first.
-                    If Not PrinterSettings.InstalledPrinters.Cast(Of String)().Contains(strPrinter) Then Throw New ArgumentException("No printer named '" & strPrinter & "' is installed.")
-                    pdDocument.PrinterSettings.PrinterName = strPrinter
-                End If
-                If Not pdDocument.PrinterSettings.IsValid Then Throw New InvalidPrinterException(pdDocument.PrinterSettings)
-                pdDocument.PrinterSettings.Copies = CShort(NumberOfCopies)
-                Dim intLabel As Integer = 0
-                AddHandler pdDocument.PrintPage,
-                    Sub(sender As Object, e As PrintPageEventArgs)
-                        Using fntLabel As New Font(FontFamily.GenericSansSerif, 10)
-                            e.Graphics.DrawString(lstLabels(intLabel), fntLabel, Brushes.Black, e.MarginBounds)
-                        End Using
-                        intLabel += 1
-                        e.HasMorePages = intLabel < lstLabels.Count
-                    End Sub
-                pdDocument.Print()
-            End Using
+            TextPages.Print(lstLabels, If(String.IsNullOrEmpty(strPrinterName), PrinterName, strPrinterName), NumberOfCopies, False, FontFamily.GenericSansSerif)
         End Sub
 
     End Class
