@@ -18,6 +18,14 @@ Public Class frmLabels
             ' which would also reset the controls to the defaults below.
             If m_leCurrentLabel Is value Then Return
 
+            ' Mono leaves a cleared Binding hooked to its control, still writing into the entry it
+            ' was bound to whenever the control is validated. Never stops that before the clearing.
+            For Each ctlBound As Control In New Control() {txtLabelID, txtLabelName, txtLabelFileName, nudConnection, cmbLabelOrientation, nudPrintQuantity, txtLabelSql, txtLabelSqlParamName, txtLabelXslt, chkLabelEnabled}
+                For Each bndOld As Binding In ctlBound.DataBindings
+                    bndOld.DataSourceUpdateMode = DataSourceUpdateMode.Never
+                Next
+            Next
+
             ' Each control's bindings are cleared before its value is reset. Otherwise the blank
             ' or default value would be written back into the entry that was being shown.
             txtLabelID.DataBindings.Clear()
@@ -149,6 +157,8 @@ Public Class frmLabels
 
             If ofdLabel.ShowDialog(Me) = DialogResult.OK Then
                 CurrentLabel.FileName = ofdLabel.FileName
+                ' Mono's Binding does not follow PropertyChanged, so the box reads the new value itself.
+                txtLabelFileName.DataBindings("Text").ReadValue()
             End If
         End Using
     End Sub
@@ -163,6 +173,8 @@ Public Class frmLabels
 
             If ofdSql.ShowDialog(Me) = DialogResult.OK Then
                 CurrentLabel.Sql = File.ReadAllText(ofdSql.FileName)
+                ' Mono's Binding does not follow PropertyChanged, so the box reads the new value itself.
+                txtLabelSql.DataBindings("Text").ReadValue()
             End If
         End Using
     End Sub
@@ -190,6 +202,8 @@ Public Class frmLabels
 
             If ofdXslt.ShowDialog(Me) = DialogResult.OK Then
                 CurrentLabel.Xslt = File.ReadAllText(ofdXslt.FileName)
+                ' Mono's Binding does not follow PropertyChanged, so the box reads the new value itself.
+                txtLabelXslt.DataBindings("Text").ReadValue()
             End If
         End Using
     End Sub

@@ -255,6 +255,14 @@ Public Class frmPrinters
             ' Bindings are cleared before the controls are blanked, so the blanking is not written
             ' back into the entry being left.
             If Me.m_peCurrentPrinter IsNot value Then
+                ' Mono leaves a cleared Binding hooked to its control, still writing into the entry it
+                ' was bound to whenever the control is validated. Never stops that before the clearing.
+                For Each ctlBound As Control In New Control() {txtPrinterID, txtPrinterName, txtPrinterDescription, cmbPrinterWindowsName, chkPrinterEnabled, txtPrinterNotes}
+                    For Each bndOld As Binding In ctlBound.DataBindings
+                        bndOld.DataSourceUpdateMode = DataSourceUpdateMode.Never
+                    Next
+                Next
+
                 txtPrinterID.DataBindings.Clear()
                 txtPrinterID.Text = String.Empty
 
