@@ -352,7 +352,7 @@ Partial Class frmLabels
         'butLabelXsltExport
         '
         Me.butLabelXsltExport.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.butLabelXsltExport.Location = New System.Drawing.Point(87, 395)
+        Me.butLabelXsltExport.Location = New System.Drawing.Point(87, 317)
         Me.butLabelXsltExport.Name = "butLabelXsltExport"
         Me.butLabelXsltExport.Size = New System.Drawing.Size(75, 23)
         Me.butLabelXsltExport.TabIndex = 10
@@ -362,7 +362,7 @@ Partial Class frmLabels
         'butLabelXsltImport
         '
         Me.butLabelXsltImport.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.butLabelXsltImport.Location = New System.Drawing.Point(6, 395)
+        Me.butLabelXsltImport.Location = New System.Drawing.Point(6, 317)
         Me.butLabelXsltImport.Name = "butLabelXsltImport"
         Me.butLabelXsltImport.Size = New System.Drawing.Size(75, 23)
         Me.butLabelXsltImport.TabIndex = 9
@@ -379,7 +379,7 @@ Partial Class frmLabels
         Me.txtLabelXslt.Multiline = True
         Me.txtLabelXslt.Name = "txtLabelXslt"
         Me.txtLabelXslt.ScrollBars = System.Windows.Forms.ScrollBars.Both
-        Me.txtLabelXslt.Size = New System.Drawing.Size(582, 383)
+        Me.txtLabelXslt.Size = New System.Drawing.Size(582, 305)
         Me.txtLabelXslt.TabIndex = 8
         '
         'butLabelFileNameBrowse
