@@ -22,11 +22,11 @@ Public Class FormsTests
     End Sub
 
     ''' <summary>
-    ''' Sets a bound control's value and writes it to the entry, as leaving the control does.
+    ''' Sets a control's value and validates the form's controls, as leaving the control does.
     ''' </summary>
     Private Shared Sub Edit(ByVal ctlControl As Control, ByVal strProperty As String, ByVal objValue As Object)
         CallByName(ctlControl, strProperty, CallType.Let, objValue)
-        ctlControl.DataBindings(strProperty).WriteValue()
+        ctlControl.FindForm().ValidateChildren()
     End Sub
 
     <Fact>
@@ -81,19 +81,20 @@ Public Class FormsTests
                                          For Each strName As String In {"Front", "Back"}
                                              frmPrinters.butAdd.PerformClick()
                                              Edit(frmPrinters.txtPrinterName, "Text", strName)
-                                             Edit(frmPrinters.txtPrinterDescription, "Text", "Dock 1")
+                                             Edit(frmPrinters.txtPrinterDescription, "Text", "Dock " & strName)
                                              Edit(frmPrinters.cmbPrinterWindowsName, "Text", "PDF")
-                                             Edit(frmPrinters.chkPrinterEnabled, "Checked", True)
+                                             Edit(frmPrinters.chkPrinterEnabled, "Checked", strName = "Front")
                                          Next
                                          frmPrinters.butOk.PerformClick()
                                      End Sub)
             frmConfig.butPrinters.PerformClick()
 
             WhenOpen(Of frmPrinters)(Sub(frmPrinters)
-                                         frmPrinters.lbPrinters.SelectedIndex = 0
-                                         Edit(frmPrinters.txtPrinterName, "Text", "Front door")
+                                         Assert.Equal({"Front", "Back"}, frmPrinters.lbPrinters.Items.Cast(Of frmPrinters.PrinterEntry)().Select(Function(pe) pe.Name))
                                          frmPrinters.lbPrinters.SelectedIndex = 1
                                          frmPrinters.butDelete.PerformClick()
+                                         frmPrinters.lbPrinters.SelectedIndex = 0
+                                         Edit(frmPrinters.txtPrinterName, "Text", "Front door")
                                          frmPrinters.butOk.PerformClick()
                                      End Sub)
             frmConfig.butPrinters.PerformClick()
@@ -111,7 +112,7 @@ Public Class FormsTests
             Assert.Equal(1, lstPrinters.Count)
             Assert.Equal(1, lstPrinters(0).ID)
             Assert.Equal("Front door", lstPrinters(0).Name)
-            Assert.Equal("Dock 1", lstPrinters(0).Description)
+            Assert.Equal("Dock Front", lstPrinters(0).Description)
             Assert.Equal("PDF", lstPrinters(0).WindowsName)
             Assert.True(lstPrinters(0).Enabled)
         End Using
@@ -143,17 +144,12 @@ Public Class FormsTests
         AddLabelType("old.tl", "SELECT 1")
         Using frmConfig As New frmConfig()
             frmConfig.Show()
-            ' Under Mono a cleared binding keeps writing into the entry shown before, so the
-            ' delete is saved before another entry is bound.
             WhenOpen(Of frmLabels)(Sub(frmLabels)
                                        Assert.Equal(1, frmLabels.lbLabelTypes.Items.Count)
                                        frmLabels.lbLabelTypes.SelectedIndex = 0
                                        frmLabels.butDelete.PerformClick()
-                                       frmLabels.butOk.PerformClick()
-                                   End Sub)
-            frmConfig.butLabels.PerformClick()
-
-            WhenOpen(Of frmLabels)(Sub(frmLabels)
+                                       frmLabels.butAdd.PerformClick()
+                                       Edit(frmLabels.txtLabelName, "Text", "Case")
                                        frmLabels.butAdd.PerformClick()
                                        Edit(frmLabels.txtLabelName, "Text", "Pallet")
                                        Edit(frmLabels.txtLabelFileName, "Text", "pallet.tl")
@@ -178,8 +174,10 @@ Public Class FormsTests
 
         Using scConnection As New SqlClient.SqlConnection(g_Settings.ConnectionStringPCS)
             scConnection.Open()
-            Dim leLabel As frmLabels.LabelEntry = frmLabels.LabelEntry.LoadLabelTypes(scConnection).Single()
-            Assert.Equal(2, leLabel.ID)
+            Dim lstLabels = frmLabels.LabelEntry.LoadLabelTypes(scConnection)
+            Assert.Equal({"Case", "Pallet"}, lstLabels.Select(Function(le) le.Name))
+            Dim leLabel As frmLabels.LabelEntry = lstLabels(1)
+            Assert.Equal(3, leLabel.ID)
             Assert.Equal("Pallet", leLabel.Name)
             Assert.Equal("pallet.tl", leLabel.FileName)
             Assert.Equal(1, leLabel.ConnectionIndex)
