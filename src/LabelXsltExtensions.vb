@@ -128,9 +128,9 @@ Public Class LabelXsltExtensions
                     ' The third AI character picks the format within the 40 family.
                     strGS1FurtherClassification = strAICode.Substring(2, 1)
                     Select Case strGS1FurtherClassification
-                        Case "0", "1", "2" ' Variable length
+                        Case "0", "1", "3" ' Variable length
                             Return strAICode & GS1Variable(strValue)
-                        Case "3" ' Fixed length
+                        Case "2" ' Fixed length
                             Return strAICode & GS1Fixed(strValue, 17)
                         Case Else
                             Throw New Exception("AI code " & strAICode & " is not understood.")
@@ -288,14 +288,15 @@ Public Class LabelXsltExtensions
     Private Function GS1Decimal(ByVal decValue As Decimal, _
                                 ByVal intPlaces As Integer) As String
 
-        ' For example, 12.5 with two places gives "12.50" and then "1250". Only "." is removed.
-        Dim strValue As String = decValue.ToString("F" & intPlaces).Replace(".", "")
+        ' For example, 12.5 with two places gives "12.50" and then "1250", whatever the culture's
+        ' decimal separator.
+        Dim strValue As String = decValue.ToString("F" & intPlaces, Globalization.CultureInfo.InvariantCulture).Replace(".", "")
         ' GS1 decimal fields are six digits. Shorter results are zero-padded on the left, and
-        ' longer ones keep their first six characters.
-        If strValue.Length < 6 Then
+        ' longer ones do not fit, so the label stops rather than print a wrong amount.
+        If strValue.Length <= 6 Then
             Return New String("0", 6 - strValue.Length) & strValue
         Else
-            Return strValue.Substring(0, 6)
+            Throw New Exception("Value " & decValue & " does not fit a six-digit GS1 decimal field.")
         End If
 
     End Function
@@ -362,8 +363,9 @@ Public Class LabelXsltExtensions
     ''' <returns>String.</returns>
     Public Function FormatDateTimeLong(ByVal dValue As DateTime) As String
 
-        ' The two spaces between the date and the time are printed as written.
-        Return dValue.ToString("dddd, dd/MM/yyyy  HH:mm tt")
+        ' The two spaces between the date and the time are printed as written. The hour is on the
+        ' 12-hour clock, as the AM/PM designator that follows it says.
+        Return dValue.ToString("dddd, dd/MM/yyyy  hh:mm tt")
 
     End Function
 

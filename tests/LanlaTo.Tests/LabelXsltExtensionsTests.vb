@@ -23,8 +23,21 @@ Public Class LabelXsltExtensionsTests
         Assert.Equal(String.Empty, m_lxeExtensions.GS1Field("21", Nothing))
         Assert.Equal("17260304", m_lxeExtensions.GS1Field("17", "2026-03-04"))
         Assert.Equal("3102001250", m_lxeExtensions.GS1Field("3102", "12.5"))
-        Assert.Equal("40300000000000000ABC", m_lxeExtensions.GS1Field("403", "ABC"))
+        Assert.Equal("40200000000000001234", m_lxeExtensions.GS1Field("402", "1234"))
+        Assert.Equal("403ABCÈ", m_lxeExtensions.GS1Field("403", "ABC"))
         Assert.ThrowsAny(Of Exception)(Function() m_lxeExtensions.GS1Field("99", "X"))
+    End Sub
+
+    <Fact>
+    Public Sub GS1DecimalIsSixDigitsWithoutSeparatorInAnyCulture()
+        Dim ciCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Assert.Equal("3102001250", m_lxeExtensions.GS1Field("3102", "12,5"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = ciCulture
+        End Try
+        Assert.ThrowsAny(Of Exception)(Function() m_lxeExtensions.GS1Field("3102", "12345.67"))
     End Sub
 
 End Class
