@@ -389,8 +389,8 @@ Public Class PrintJob
     ''' <summary>
     ''' Rebuilds a table from the stylesheet output. Optional Fields elements declare typed
     ''' columns: each child's name becomes a column, and its Type attribute is resolved by
-    ''' Type.GetType, ignoring case and throwing on an unknown name. Record elements then become
-    ''' rows, and any field not declared gets a String column.
+    ''' Type.GetType, ignoring case and throwing on an unknown name. Record elements in Data then
+    ''' become rows, and any field not declared gets a String column.
     ''' </summary>
     Private Function SaveXmlData(ByVal xdDocument As XmlDocument) As DataTable
         SaveXmlData = New DataTable("Label")
@@ -404,7 +404,7 @@ Public Class PrintJob
             Next
         End If
         For Each xeData As XmlElement In xdDocument.DocumentElement.GetElementsByTagName("Data")
-            For Each xeRecord As XmlElement In xdDocument.DocumentElement.GetElementsByTagName("Record")
+            For Each xeRecord As XmlElement In xeData.GetElementsByTagName("Record")
                 Dim drData As DataRow = SaveXmlData.NewRow
                 For Each xeFieldElement As XmlElement In xeRecord.ChildNodes
                     If Not SaveXmlData.Columns.Contains(xeFieldElement.LocalName) Then

@@ -194,7 +194,7 @@ Public Class frmXsltTest
 
         For Each xeData As XmlElement In xdDocument.DocumentElement.GetElementsByTagName("Data")
 
-            For Each xeRecord As XmlElement In xdDocument.DocumentElement.GetElementsByTagName("Record")
+            For Each xeRecord As XmlElement In xeData.GetElementsByTagName("Record")
 
                 Dim drRow As DataRow = dtResult.NewRow
 

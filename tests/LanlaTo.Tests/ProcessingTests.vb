@@ -134,6 +134,21 @@ Public Class ProcessingTests
     End Sub
 
     <Fact>
+    Public Sub TransformTakesEachDataElementsRecordsOnce()
+        UseNewDatabases()
+        AddJob(AddPrinter("Dock 1"), AddLabelType("item.tl", "SELECT 1 AS [A]", 0,
+            "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/"">" &
+            "<Label><Data><Record><N>1</N></Record></Data><Data><Record><N>2</N></Record></Data><Record><N>stray</N></Record></Label>" &
+            "</xsl:template></xsl:stylesheet>"))
+        Using scConnection As New SqlClient.SqlConnection(g_Settings.ConnectionStringPCS)
+            scConnection.Open()
+            Dim pjJob As PrintJob = PrintJob.GetPendingPrintJobs(scConnection).Single()
+            Dim dtLabels As DataTable = pjJob.TransformLabelData(pjJob.GetLabelData())
+            Assert.Equal({"1", "2"}, dtLabels.Rows.Cast(Of DataRow)().Select(Function(drRow) CStr(drRow("N"))))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PrinterLocationLimitsTheJobsPrinted()
         UseNewDatabases()
         g_Settings.UsePrinterLocation = "Dock 1"
