@@ -512,9 +512,7 @@ Public Class frmLabels
                     scmd.ExecuteNonQuery()
                 End Using
 
-                ' Clearing the ID means that, if the entry were saved again, it would be inserted
-                ' rather than updated.
-                m_intID = Nothing
+                ' The ID stays, so OK pressed again after a rolled-back save deletes the row again.
             End If
         End Sub
 

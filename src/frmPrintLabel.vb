@@ -78,10 +78,10 @@ Public Class frmPrintLabel
         t.Font.Bold = True
 
 
-        ' The barcode starts at mid-height and spans the middle half of the width. A 100 mm wide
+        ' The barcode fills the lower half and spans the middle half of the width. A 100 mm wide
         ' label gives x 25 mm and width 50 mm.
         Dim b As BarcodeItem = New BarcodeItem(width / 4, height / 2, _
-            width / 2, 80, BarcodeSymbology.Code39Extended, Me.m_intPrinterID.ToString)
+            width / 2, height / 2, BarcodeSymbology.Code39Extended, Me.m_intPrinterID.ToString)
         b.HumanReadableText = Me.m_intPrinterID.ToString
         b.TextFont.Name = "Arial"
         b.TextFont.Size = 8

@@ -53,7 +53,7 @@ Public Class frmPrinters
             End Set
         End Property
 
-        Private m_strWindowsName As String = Nothing
+        Private m_strWindowsName As String = String.Empty
         Public Property WindowsName As String
             Get
                 Return Me.m_strWindowsName
@@ -189,9 +189,8 @@ Public Class frmPrinters
                     scCommand.ExecuteNonQuery()
                 End Using
 
-                ' Clearing the ID makes a second Delete do nothing. An entry that was never saved
-                ' has no ID and needs no SQL.
-                Me.m_intID = Nothing
+                ' The ID stays, so OK pressed again after a rolled-back save deletes the row again.
+                ' An entry that was never saved has no ID and needs no SQL.
             End If
         End Sub
 
@@ -298,10 +297,10 @@ Public Class frmPrinters
                     txtPrinterNotes.DataBindings.Add("Text", Me.m_peCurrentPrinter, "Notes")
                 End If
 
-                ' Editing, deleting and test printing need a current entry.
+                ' Editing and deleting need a current entry; test printing needs its saved ID.
                 pnlSettings.Enabled = (Me.m_peCurrentPrinter IsNot Nothing)
                 butDelete.Enabled = (Me.m_peCurrentPrinter IsNot Nothing)
-                butPrintLabel.Enabled = (Me.m_peCurrentPrinter IsNot Nothing)
+                butPrintLabel.Enabled = (Me.m_peCurrentPrinter IsNot Nothing AndAlso Me.m_peCurrentPrinter.ID.HasValue)
             End If
         End Set
     End Property

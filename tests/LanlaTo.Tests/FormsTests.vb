@@ -101,6 +101,7 @@ Public Class FormsTests
 
             WhenOpen(Of frmPrinters)(Sub(frmPrinters)
                                          frmPrinters.butAdd.PerformClick()
+                                         Assert.False(frmPrinters.butPrintLabel.Enabled, "an unsaved printer has no ID to print")
                                          frmPrinters.butClose.PerformClick()
                                      End Sub)
             frmConfig.butPrinters.PerformClick()
@@ -123,6 +124,7 @@ Public Class FormsTests
         UseNewDatabases()
         AddPrinter("Dock 1")
         Dim intPdfs As Integer = PdfCount()
+        Dim tlLabel As Neodynamic.SDK.Printing.ThermalLabel = Nothing
         Using frmPrinters As New frmPrinters()
             frmPrinters.Show()
             WhenOpen(Of frmPrintLabel)(Sub(frmPrintLabel)
@@ -130,12 +132,43 @@ Public Class FormsTests
                                            frmPrintLabel.nudWidth.Value = 50
                                            frmPrintLabel.nudHeight.Value = 30
                                            frmPrintLabel.cmbLabelOrientation.SelectedIndex = 1
+                                           tlLabel = GetType(frmPrintLabel).GetMethod("CreateLabel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frmPrintLabel, Nothing)
                                            frmPrintLabel.butPrint.PerformClick()
                                            frmPrintLabel.butCancel.PerformClick()
                                        End Sub)
             frmPrinters.butPrintLabel.PerformClick()
         End Using
+        Assert.All(tlLabel.Items, Sub(itItem) Assert.InRange(itItem.Y + itItem.Height, 0, tlLabel.Height))
         Assert.True(WaitFor(Function() PdfCount() > intPdfs, 60000), "no PDF was printed")
+    End Sub
+
+    ''' <summary>
+    ''' A save that fails rolls back the deletes before it; OK again must delete them again.
+    ''' </summary>
+    <Fact>
+    Public Sub DeletesRunAgainAfterARollbackAndAPrinterSavesWithoutDevice()
+        UseNewDatabases()
+        AddPrinter("Dock 1")
+        AddLabelType("old.tl", "SELECT 1")
+        Using scConnection As New SqlClient.SqlConnection(g_Settings.ConnectionStringPCS)
+            scConnection.Open()
+            Dim pePrinter As frmPrinters.PrinterEntry = frmPrinters.PrinterEntry.LoadPrinters(scConnection).Single()
+            Dim leLabel As frmLabels.LabelEntry = frmLabels.LabelEntry.LoadLabelTypes(scConnection).Single()
+            For Each blnCommit As Boolean In {False, True}
+                Using stTransaction As SqlClient.SqlTransaction = scConnection.BeginTransaction()
+                    pePrinter.Delete(scConnection, stTransaction)
+                    leLabel.Delete(scConnection, stTransaction)
+                    If blnCommit Then
+                        Call New frmPrinters.PrinterEntry().Save(scConnection, stTransaction)
+                        stTransaction.Commit()
+                    Else
+                        stTransaction.Rollback()
+                    End If
+                End Using
+            Next
+            Assert.Equal({"New Printer"}, frmPrinters.PrinterEntry.LoadPrinters(scConnection).Select(Function(pe) pe.Name))
+            Assert.Empty(frmLabels.LabelEntry.LoadLabelTypes(scConnection))
+        End Using
     End Sub
 
     <Fact>
