@@ -50,8 +50,8 @@ Public Class TaskDaemon
                 Log.LogInfo("Connection to database failed - will continue to try every 10 seconds until connection established.")
                 blnComplete = False
             End If
-        Catch
-
+        Catch ex As Exception
+            Log.LogError("Failed to complete startup process.", ex)
         Finally
             ' blnComplete stays False if PerformStartup throws, so a failed startup is retried the
             ' same way as an unreachable database.

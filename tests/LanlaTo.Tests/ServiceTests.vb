@@ -37,7 +37,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub TaskDaemonWaitsForTheDatabasesThenPrints()
         Dim strPort As String = FreePort()
-        g_Settings = New clsSettings With {.ConnectionStringPCS = ConnectionString("PCS", strPort), .ConnectionStringSMS = ConnectionString("SMS", strPort), .PollingIntervalMS = 500}
+        g_Settings = New clsSettings With {.ConnectionStringPCS = ConnectionString("PCS", strPort), .ConnectionStringSMS = ConnectionString("SMS", strPort), .PollingIntervalMS = -2}
         Using lcLog As New LogCapture(), tdDaemon As New TaskDaemon()
             Assert.Contains("Connection to database failed - will continue to try every 10 seconds until connection established.", lcLog.Text())
 
@@ -54,6 +54,9 @@ Public Class ServiceTests
                                             Return False
                                         End Try
                                     End Function))
+                ' The processor refuses a negative interval: the failed start is logged and retried.
+                Assert.True(WaitFor(Function() lcLog.Text().Contains("Failed to complete startup process."), 30000))
+                g_Settings.PollingIntervalMS = 500
                 Dim gJob As Guid = AddJob(AddPrinter("Dock 1"), AddLabelType("item.doc", "SELECT 1 AS [A]"))
 
                 Assert.True(WaitFor(Function() JobState(gJob) <> "PENDING", 60000))
