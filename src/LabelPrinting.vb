@@ -228,17 +228,14 @@ Public Class LabelPrinting
                             intRead = zseStream.Read(imgBuf2, intLen, imgBuf2.Length - intLen)
                             intLen += intRead
                         Loop Until intLen = zaArchive.Entries(0).Length OrElse intRead = 0
-                        Using msStream2 = New MemoryStream(imgBuf2)
-                            bOut = Bitmap.FromStream(msStream2)
-                        End Using
+                        ' GDI+ reads a bitmap's stream while the bitmap lives, so the stream is left open.
+                        bOut = Bitmap.FromStream(New MemoryStream(imgBuf2))
                     End Using
                 End Using
             End Using
         Else
             'PNG
-            Using msStr = New MemoryStream(imgBuf)
-                bOut = Bitmap.FromStream(msStr)
-            End Using
+            bOut = Bitmap.FromStream(New MemoryStream(imgBuf))
         End If
         ' The DPI is stamped on the bitmap so that size divided by resolution gives inches.
         bOut.SetResolution(intDpi, intDpi)

@@ -29,19 +29,22 @@ Public Class ReportPrinting
 
 #Region "Methods"
     Public Sub Print()
-        If Not DataSource Is Nothing Then
-            m_rdReport.SetDataSource(DataSource)
-            m_rdReport.VerifyDatabase()
-        End If
+        Try
+            If Not DataSource Is Nothing Then
+                m_rdReport.SetDataSource(DataSource)
+                m_rdReport.VerifyDatabase()
+            End If
 
-        ' A Printer of Nothing or "(Default)" leaves the printer stored in the report unchanged.
-        If Not Printer Is Nothing AndAlso Printer <> "(Default)" Then
-            m_rdReport.PrintOptions.PrinterName = Printer
-        End If
+            ' A Printer of Nothing or "(Default)" leaves the printer stored in the report unchanged.
+            If Not Printer Is Nothing AndAlso Printer <> "(Default)" Then
+                m_rdReport.PrintOptions.PrinterName = Printer
+            End If
 
-        ' A start and end page of 0 prints every page, uncollated.
-        m_rdReport.PrintToPrinter(Me.Copies, False, 0, 0)
-        m_rdReport.Dispose()
+            ' A start and end page of 0 prints every page, uncollated.
+            m_rdReport.PrintToPrinter(Me.Copies, False, 0, 0)
+        Finally
+            m_rdReport.Dispose()
+        End Try
     End Sub
 #End Region
 

@@ -93,23 +93,19 @@ Module modMain
                 End If
             ElseIf strArgs(intPos).ToLower = "-logfolder" OrElse strArgs(intPos).ToLower = "/logfolder" Then
                 If intPos + 1 < strArgs.Length Then
-                    If intPos + 1 < strArgs.Length Then
-                        intPos += 1
-                        cloOutput.LogFolder = strArgs(intPos)
-                    Else
-                        Throw New ApplicationException("Missing parameter for command line option ""logfolder""")
-                    End If
+                    intPos += 1
+                    cloOutput.LogFolder = strArgs(intPos)
+                Else
+                    Throw New ApplicationException("Missing parameter for command line option ""logfolder""")
                 End If
             ElseIf strArgs(intPos).ToLower = "-loglevel" OrElse strArgs(intPos).ToLower = "/loglevel" Then
                 If intPos + 1 < strArgs.Length Then
-                    If intPos + 1 < strArgs.Length Then
-                        intPos += 1
-                        ' Names are matched case-insensitively. An unknown name throws, which Main
-                        ' reports.
-                        cloOutput.LogLevel = [Enum].Parse(GetType(LogLevel), strArgs(intPos), True)
-                    Else
-                        Throw New ApplicationException("Missing parameter for command line option ""loglevel""")
-                    End If
+                    intPos += 1
+                    ' Names are matched case-insensitively. An unknown name throws, which Main
+                    ' reports.
+                    cloOutput.LogLevel = [Enum].Parse(GetType(LogLevel), strArgs(intPos), True)
+                Else
+                    Throw New ApplicationException("Missing parameter for command line option ""loglevel""")
                 End If
             End If
         Next
