@@ -192,6 +192,7 @@ Public Class FormsTests
                                        Edit(frmLabels.txtLabelSql, "Text", "SELECT @ID AS [ID]")
                                        Edit(frmLabels.txtLabelSqlParamName, "Text", "@ID")
                                        frmLabels.TabControl1.SelectedIndex = 1
+                                       Assert.InRange(frmLabels.butLabelXsltImport.Bottom, frmLabels.txtLabelXslt.Bottom, frmLabels.TabPage2.ClientSize.Height)
                                        Edit(frmLabels.txtLabelXslt, "Text", LABEL_XSLT)
                                        Edit(frmLabels.chkLabelEnabled, "Checked", False)
                                        frmLabels.butOk.PerformClick()
