@@ -399,7 +399,7 @@ Public Class LabelXsltExtensions
             intArray(i) = Int32.Parse(strBarcode.Chars(i))
         Next i
 
-        Dim strtCheckDigit As Integer
+        Dim intCheckSum As Integer
 
         ' Switches on the finished barcode length. Any other length throws.
         Select Case strBarcode.Length + 1
@@ -410,9 +410,9 @@ Public Class LabelXsltExtensions
                 For i = 0 To intArray.Length - 1
                     If Not String.IsNullOrEmpty(intArray(i)) Then
                         If (i And 1) = 0 Then
-                            strtCheckDigit += (intArray(i) * 3)
+                            intCheckSum += (intArray(i) * 3)
                         Else
-                            strtCheckDigit += (intArray(i) * 1)
+                            intCheckSum += (intArray(i) * 1)
                         End If
                     End If
                 Next
@@ -423,9 +423,9 @@ Public Class LabelXsltExtensions
                 For i = 0 To intArray.Length - 1
                     If Not String.IsNullOrEmpty(intArray(i)) Then
                         If (i And 1) = 0 Then
-                            strtCheckDigit += (intArray(i) * 3)
+                            intCheckSum += (intArray(i) * 3)
                         Else
-                            strtCheckDigit += (intArray(i) * 1)
+                            intCheckSum += (intArray(i) * 1)
                         End If
                     End If
                 Next
@@ -438,9 +438,9 @@ Public Class LabelXsltExtensions
                 For i = 0 To intArray.Length - 1
                     If Not String.IsNullOrEmpty(intArray(i)) Then
                         If (i And 1) = 0 Then
-                            strtCheckDigit += (intArray(i) * 1)
+                            intCheckSum += (intArray(i) * 1)
                         Else
-                            strtCheckDigit += (intArray(i) * 3)
+                            intCheckSum += (intArray(i) * 3)
                         End If
                     End If
                 Next
@@ -451,9 +451,9 @@ Public Class LabelXsltExtensions
                 For i = 0 To intArray.Length - 1
                     If Not String.IsNullOrEmpty(intArray(i)) Then
                         If (i And 1) = 0 Then
-                            strtCheckDigit += (intArray(i) * 3)
+                            intCheckSum += (intArray(i) * 3)
                         Else
-                            strtCheckDigit += (intArray(i) * 1)
+                            intCheckSum += (intArray(i) * 1)
                         End If
                     End If
                 Next
@@ -464,9 +464,9 @@ Public Class LabelXsltExtensions
                 For i = 0 To intArray.Length - 1
                     If Not String.IsNullOrEmpty(intArray(i)) Then
                         If (i And 1) = 0 Then
-                            strtCheckDigit += (intArray(i) * 3)
+                            intCheckSum += (intArray(i) * 3)
                         Else
-                            strtCheckDigit += (intArray(i) * 1)
+                            intCheckSum += (intArray(i) * 1)
                         End If
                     End If
                 Next
@@ -474,7 +474,7 @@ Public Class LabelXsltExtensions
                 Throw New Exception("Invalid pre-check-digit barcode length.")
         End Select
         ' Take modulus 10 of the total sum
-        Dim intResult As Integer = strtCheckDigit Mod 10
+        Dim intResult As Integer = intCheckSum Mod 10
         ' Subtract the modulus from 10 to get the check digit.
         ' Change 10 to 0 (ZERO)
         If intResult > 0 Then

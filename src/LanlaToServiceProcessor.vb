@@ -36,7 +36,7 @@ Public Class LanlaToServiceProcessor
         ' A due time of 0 starts the first poll at once on a thread-pool thread. The interval is
         ' read only here, so a new PollingIntervalMS takes effect only with a new processor. Ticks
         ' can overlap if a poll runs longer than the interval.
-        m_tPollingTimer = New Timer(AddressOf OnPollintTimerExpire, Nothing, 0, g_Settings.PollingIntervalMS)
+        m_tPollingTimer = New Timer(AddressOf OnPollingTimerExpire, Nothing, 0, g_Settings.PollingIntervalMS)
 
     End Sub
 
@@ -45,7 +45,7 @@ Public Class LanlaToServiceProcessor
     ''' </summary>
     ''' <param name="state"></param>
     ''' <remarks></remarks>
-    Private Sub OnPollintTimerExpire(ByVal state As Object)
+    Private Sub OnPollingTimerExpire(ByVal state As Object)
 
         Try
 
@@ -277,21 +277,21 @@ Public Class LanlaToServiceProcessor
                             DeleteCrystalTempFiles()
 
                             ' Print label
-                            Dim lpThermalLabel As New ReportPrinting(IO.Path.Combine(g_Settings.LabelPath, pjPrintJob.LabelFileName))
+                            Dim rpReport As New ReportPrinting(IO.Path.Combine(g_Settings.LabelPath, pjPrintJob.LabelFileName))
 
                             ' Printer
-                            lpThermalLabel.Printer = pjPrintJob.PrinterName
+                            rpReport.Printer = pjPrintJob.PrinterName
 
                             ' Num copies
-                            lpThermalLabel.Copies = pjPrintJob.LabelCopies * pjPrintJob.Copies
+                            rpReport.Copies = pjPrintJob.LabelCopies * pjPrintJob.Copies
 
                             ' Set data source
-                            lpThermalLabel.DataSource = dtLabels
+                            rpReport.DataSource = dtLabels
 
                             ' Print
                             Try
 
-                                lpThermalLabel.Print()
+                                rpReport.Print()
                                 ' As with labels, a failure here marks a report that already
                                 ' printed as errored.
                                 pjPrintJob.MarkAsPrinted(scConnectionPCS)

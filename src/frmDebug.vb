@@ -3,15 +3,15 @@
 ''' </summary>
 Public Class frmDebug
 
-    Private m_empspService As LanlaToServiceProcessor
+    Private m_empspProcessor As LanlaToServiceProcessor
 
     ''' <summary>
     ''' Disposing here stops the polling timer, so no polls keep running after the window is gone.
     ''' </summary>
     Private Sub frmDebug_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        If (Not m_empspService Is Nothing) Then
-            m_empspService.Dispose()
-            m_empspService = Nothing
+        If (Not m_empspProcessor Is Nothing) Then
+            m_empspProcessor.Dispose()
+            m_empspProcessor = Nothing
         End If
         butStart.Enabled = True
         butStop.Enabled = False
@@ -20,16 +20,16 @@ Public Class frmDebug
     Private Sub butStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butStart.Click
         ' Start is disabled once a processor exists, so only one processor and one timer run at a
         ' time.
-        m_empspService = New LanlaToServiceProcessor()
+        m_empspProcessor = New LanlaToServiceProcessor()
 
         butStart.Enabled = False
         butStop.Enabled = True
     End Sub
 
     Private Sub butStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butStop.Click
-        If (Not m_empspService Is Nothing) Then
-            m_empspService.Dispose()
-            m_empspService = Nothing
+        If (Not m_empspProcessor Is Nothing) Then
+            m_empspProcessor.Dispose()
+            m_empspProcessor = Nothing
         End If
         butStart.Enabled = True
         butStop.Enabled = False

@@ -22,7 +22,7 @@ Module modMain
         End Try
 
         ' Set only by -? or /?. The usage text is printed and nothing is logged.
-        If cloOptions.ShowConfig Then
+        If cloOptions.ShowUsage Then
             Console.WriteLine("Command line options:")
             Console.WriteLine("    -service                 Start as a Windows service (default)")
             Console.WriteLine("    -config                  Show configuration dialog")
@@ -74,7 +74,7 @@ Module modMain
         Dim strArgs() As String = Environment.GetCommandLineArgs
         For intPos As Integer = 1 To strArgs.Length - 1
             If strArgs(intPos).ToLower = "-?" OrElse strArgs(intPos).ToLower = "/?" Then
-                cloOutput.ShowConfig = True
+                cloOutput.ShowUsage = True
                 Return cloOutput
             ElseIf strArgs(intPos).ToLower = "-service" OrElse strArgs(intPos).ToLower = "/service" Then
                 cloOutput.ApplicationMode = CommandLineOptions.ApplicationModeEnum.Service
@@ -120,7 +120,7 @@ Module modMain
             Config
             Debug
         End Enum
-        Public Property ShowConfig As Boolean = False
+        Public Property ShowUsage As Boolean = False
         Public Property ApplicationMode As ApplicationModeEnum = ApplicationModeEnum.Service
         Public Property LogLevel As LogLevel?
         Public Property ConfigFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Valtatia Pty Ltd", "Mobile Printing Service")
