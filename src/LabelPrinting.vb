@@ -98,11 +98,9 @@ Public Class LabelPrinting
     ''' m_bPrintImage.
     ''' </summary>
     Private Sub m_pdPrintDoc_BeginPrint(sender As Object, e As PrintEventArgs) Handles m_pdPrintDoc.BeginPrint
-        Dim bThree As Bitmap
-        Using bTwo = RenderLabelBitmap(m_intInternalDpi)
-            bThree = CreateBitmapNearest(bTwo)
+        Using bLabel = RenderLabelBitmap(m_intInternalDpi)
+            m_bPrintImage = CreateBitmapNearest(bLabel)
         End Using
-        m_bPrintImage = bThree
     End Sub
     Private Sub m_pdPrintDoc_EndPrint(sender As Object, e As PrintEventArgs) Handles m_pdPrintDoc.EndPrint
         m_bPrintImage.Dispose()
@@ -135,7 +133,7 @@ Public Class LabelPrinting
         Dim intY As Integer
         Dim bmNew As Bitmap
         Dim bdData As System.Drawing.Imaging.BitmapData
-        Dim color1 As COLOR
+        Dim cPixel As COLOR
         Dim intByteOffset As Integer
         Dim fGray(,) As Single
 
@@ -148,8 +146,8 @@ Public Class LabelPrinting
             ' Rows are addressed through Stride, and each pixel takes 4 bytes.
             intByteOffset = intY * bdData.Stride
             For intX = 0 To bdData.Width - 1
-                color1 = Runtime.InteropServices.Marshal.PtrToStructure(Of COLOR)(bdData.Scan0 + intByteOffset + intX * 4)
-                fGray(intX, intY) = color1.Grey
+                cPixel = Runtime.InteropServices.Marshal.PtrToStructure(Of COLOR)(bdData.Scan0 + intByteOffset + intX * 4)
+                fGray(intX, intY) = cPixel.Grey
             Next
         Next
         bSource.UnlockBits(bdData)
@@ -168,11 +166,11 @@ Public Class LabelPrinting
         For intY = 0 To bdData.Height - 1
             intByteOffset = intY * bdData.Stride
             For intX = 0 To bdData.Width - 1
-                color1.Grey = fGray(intX, intY)
-                ' color1 still holds the alpha of the last pixel read, so the output is forced
+                cPixel.Grey = fGray(intX, intY)
+                ' cPixel still holds the alpha of the last pixel read, so the output is forced
                 ' opaque here.
-                color1.A = 255
-                Runtime.InteropServices.Marshal.StructureToPtr(Of COLOR)(color1, bdData.Scan0 + intByteOffset + intX * 4, False)
+                cPixel.A = 255
+                Runtime.InteropServices.Marshal.StructureToPtr(Of COLOR)(cPixel, bdData.Scan0 + intByteOffset + intX * 4, False)
             Next
         Next
         bmNew.UnlockBits(bdData)
@@ -221,15 +219,15 @@ Public Class LabelPrinting
                         Dim intLen As Integer = 0
                         Dim intRead As Integer
                         ' The buffer is sized from the entry's uncompressed Length.
-                        Dim imgBuf2(CInt(zaArchive.Entries(0).Length - 1)) As Byte
+                        Dim imgEntryBuf(CInt(zaArchive.Entries(0).Length - 1)) As Byte
                         Do
                             ' Read may return fewer bytes than requested, so the loop runs until
                             ' the buffer is full or the stream returns 0.
-                            intRead = zseStream.Read(imgBuf2, intLen, imgBuf2.Length - intLen)
+                            intRead = zseStream.Read(imgEntryBuf, intLen, imgEntryBuf.Length - intLen)
                             intLen += intRead
                         Loop Until intLen = zaArchive.Entries(0).Length OrElse intRead = 0
                         ' GDI+ reads a bitmap's stream while the bitmap lives, so the stream is left open.
-                        bOut = Bitmap.FromStream(New MemoryStream(imgBuf2))
+                        bOut = Bitmap.FromStream(New MemoryStream(imgEntryBuf))
                     End Using
                 End Using
             End Using

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Xml
 Imports System.Xml.Xsl
-Imports System.Text
 Imports System.Data
 Imports System.Data.SqlClient
 
@@ -106,13 +105,13 @@ Public Class PrintJob
         End Get
     End Property
 
-    Private Sub New(ByVal gID As Guid, ByVal intPrinterID As Integer, ByVal intTypeID As Integer, ByVal strPrmaryKey As String, _
+    Private Sub New(ByVal gID As Guid, ByVal intPrinterID As Integer, ByVal intTypeID As Integer, ByVal strPrimaryKey As String, _
                     ByVal strLabelFileName As String, ByVal strLabelSql As String, ByVal strLabelSqlParamName As String, ByVal strLabelXslt As String, _
                     ByVal intOrientation As Integer, ByVal intLabelCopies As Integer, ByVal strPrinterName As String, ByVal intCopies As Integer, ByVal intConnection As Integer)
         _ID = gID
         _PrinterID = intPrinterID
         _TypeID = intTypeID
-        _PrimaryKey = strPrmaryKey
+        _PrimaryKey = strPrimaryKey
 
         _LabelFileName = strLabelFileName
         _LabelSql = strLabelSql
@@ -157,27 +156,20 @@ Public Class PrintJob
     ''' <summary>
     ''' Index 1 selects the SMS connection string; 0 and every other value fall back to PCS.
     ''' </summary>
-    Private Function ReturnConnection(ByVal intIndex As Integer)
-        Dim ConStr As Object
-
+    Private Function ReturnConnection(ByVal intIndex As Integer) As String
         Select Case intIndex
             Case 0
-                ConStr = g_Settings.ConnectionStringPCS
+                Return g_Settings.ConnectionStringPCS
             Case 1
-                ConStr = g_Settings.ConnectionStringSMS
+                Return g_Settings.ConnectionStringSMS
             Case Else
-                ConStr = g_Settings.ConnectionStringPCS
+                Return g_Settings.ConnectionStringPCS
         End Select
-
-        Return ConStr
     End Function
 
     Public Function TransformLabelData(ByVal dtData As DataTable) As DataTable
-        Dim xdInput As New XmlDocument
+        Dim xdInput As XmlDocument = LoadXmlData(dtData)
         Dim xdOutput As New XmlDocument
-        Dim sb As New StringBuilder()
-
-        xdInput = LoadXmlData(dtData)
 
         Using xnr As New XmlNodeReader(xdInput.DocumentElement)
             ' The writer appends into xdOutput, and it must be flushed and closed before
@@ -372,7 +364,7 @@ Public Class PrintJob
                             ' seconds.
                             strValue = CType(drData.Item(dcColumn), Date).ToString("O")
                         Case GetType(Guid)
-                            strValue = DirectCast(drData.Item(dcColumn), Guid).ToString()
+                            strValue = drData.Item(dcColumn).ToString()
                         Case Else
                             Throw New ApplicationException("Unsupported type for source column """ & dcColumn.ColumnName & """: " & dcColumn.DataType.FullName)
                     End Select
@@ -395,10 +387,10 @@ Public Class PrintJob
     Private Function SaveXmlData(ByVal xdDocument As XmlDocument) As DataTable
         SaveXmlData = New DataTable("Label")
         If xdDocument.DocumentElement.SelectSingleNode("Fields") IsNot Nothing Then
-            For Each xeField As XmlElement In xdDocument.DocumentElement.GetElementsByTagName("Fields")
-                For Each xeAttribute As XmlElement In xeField.ChildNodes
-                    If Not SaveXmlData.Columns.Contains(xeAttribute.LocalName) Then
-                        SaveXmlData.Columns.Add(xeAttribute.LocalName, Type.GetType(xeAttribute.GetAttribute("Type"), True, True))
+            For Each xeFields As XmlElement In xdDocument.DocumentElement.GetElementsByTagName("Fields")
+                For Each xeField As XmlElement In xeFields.ChildNodes
+                    If Not SaveXmlData.Columns.Contains(xeField.LocalName) Then
+                        SaveXmlData.Columns.Add(xeField.LocalName, Type.GetType(xeField.GetAttribute("Type"), True, True))
                     End If
                 Next
             Next

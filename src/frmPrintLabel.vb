@@ -48,14 +48,13 @@ Public Class frmPrintLabel
 
     Private Sub butPrint_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butPrint.Click
         Try
-            Dim l As ThermalLabel = CreateLabel()
-            Dim tlp As New LabelPrinting(l)
-            tlp.Copies = 1
+            Dim lpLabel As New LabelPrinting(CreateLabel())
+            lpLabel.Copies = 1
             ' The index is cast directly, so the combo items must stay in the same order as the
             ' PrintOrientation values.
-            tlp.Orientation = CType(Me.cmbLabelOrientation.SelectedIndex, PrintOrientation)
-            tlp.Printer = Me.m_strPrinterDevice
-            tlp.Print()
+            lpLabel.Orientation = CType(Me.cmbLabelOrientation.SelectedIndex, PrintOrientation)
+            lpLabel.Printer = Me.m_strPrinterDevice
+            lpLabel.Print()
         Catch ex As Exception
             MsgBox("Error printing printer label." & vbNewLine & vbNewLine & ex.GetType.ToString & ": " & ex.Message, MsgBoxStyle.Critical, "Error")
         End Try
@@ -66,33 +65,33 @@ Public Class frmPrintLabel
         Dim height As Double = Convert.ToDouble(Me.nudHeight.Value)
 
         ' Create a new ThermalLabel of the chosen size in mm
-        Dim l As New ThermalLabel(UnitType.Mm, width, height)
+        Dim tlLabel As New ThermalLabel(UnitType.Mm, width, height)
         ' Add some items to it
 
-        Dim t As TextItem = New TextItem(0, height / 2 - 10, width, 10, Me.m_strPrinterName)
+        Dim tiName As TextItem = New TextItem(0, height / 2 - 10, width, 10, Me.m_strPrinterName)
         ' The name row is 10 mm high and ends at mid-height. For a 100 mm tall label it spans 40
         ' to 50 mm.
-        t.TextAlignment = TextAlignment.Center
-        t.Font.Name = "Arial"
-        t.Font.Size = 12
-        t.Font.Bold = True
+        tiName.TextAlignment = TextAlignment.Center
+        tiName.Font.Name = "Arial"
+        tiName.Font.Size = 12
+        tiName.Font.Bold = True
 
 
         ' The barcode fills the lower half and spans the middle half of the width. A 100 mm wide
         ' label gives x 25 mm and width 50 mm.
-        Dim b As BarcodeItem = New BarcodeItem(width / 4, height / 2, _
+        Dim biBarcode As BarcodeItem = New BarcodeItem(width / 4, height / 2, _
             width / 2, height / 2, BarcodeSymbology.Code39Extended, Me.m_intPrinterID.ToString)
-        b.HumanReadableText = Me.m_intPrinterID.ToString
-        b.TextFont.Name = "Arial"
-        b.TextFont.Size = 8
-        b.TextFont.Bold = True
-        b.Sizing = BarcodeSizing.FitProportional
+        biBarcode.HumanReadableText = Me.m_intPrinterID.ToString
+        biBarcode.TextFont.Name = "Arial"
+        biBarcode.TextFont.Size = 8
+        biBarcode.TextFont.Bold = True
+        biBarcode.Sizing = BarcodeSizing.FitProportional
 
 
-        l.Items.Add(t)
-        l.Items.Add(b)
+        tlLabel.Items.Add(tiName)
+        tlLabel.Items.Add(biBarcode)
 
-        Return l
+        Return tlLabel
     End Function
 
 End Class

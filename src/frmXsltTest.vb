@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Imports System.IO
-Imports System.Text
 Imports System.Xml
 Imports System.Xml.Xsl
 
@@ -57,9 +56,8 @@ Public Class frmXsltTest
 
     Private Function TransformLabelData(dtData As DataTable) As DataTable
 
-        Dim xdSource As New XmlDocument
+        Dim xdSource As XmlDocument
         Dim xdResult As New XmlDocument
-        Dim sbLog As New StringBuilder
         Dim xtTransform As XslCompiledTransform
 
         Dim sXslt As String = File.ReadAllText("C:\Label Files\LabelPallet.xslt")
